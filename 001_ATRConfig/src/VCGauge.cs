@@ -1,0 +1,11 @@
+namespace ATRConfig
+{
+    /// <summary>
+    /// Standard is 0, the value read when the key is absent.
+    /// </summary>
+    public enum VCGauge : int
+    {
+        Standard,
+        HighRes,
+    }
+}
