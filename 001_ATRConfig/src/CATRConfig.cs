@@ -458,7 +458,7 @@ namespace ATRConfig
                 for (int iWindow = 1; iWindow < 9; ++iWindow)
                 {
                     string window = "vcockpit" + Convert.ToString(iWindow).PadLeft(2, '0');
-                    if (!ini.SectionExists(window, "ident"))
+                    if (!ini.SectionExists(window, "texture"))
                         break;
                     for (int iGauge = 0; iGauge < 256; ++iGauge)
                     {
