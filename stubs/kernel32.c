@@ -62,6 +62,7 @@ static int same_name(const char *text, size_t start, size_t end, const char *nam
         && strncasecmp(text + start, name + name_start, end - start) == 0;
 }
 
+/* A missing file has no text and a length of 0, so it holds nothing. */
 static struct spot locate(const char *text, size_t length, const char *section, const char *key)
 {
     struct spot s = { 0 };
@@ -113,9 +114,7 @@ int GetPrivateProfileString(const char *section, const char *key, const char *de
     size_t length, start = 0, end = strlen(def);
     char *text = read_file(file_name, &length);
     const char *from = def;
-    struct spot s = { 0 };
-    if (text)
-        s = locate(text, length, section, key);
+    struct spot s = locate(text, length, section, key);
     if (s.key_found)
     {
         from = text;
@@ -136,9 +135,7 @@ int GetPrivateProfileInt(const char *section, const char *key, int def, const ch
 {
     size_t length;
     char *text = read_file(file_name, &length);
-    struct spot s = { 0 };
-    if (text)
-        s = locate(text, length, section, key);
+    struct spot s = locate(text, length, section, key);
     int result = !s.key_found ? def : s.value < s.value_end ? (int)strtol(text + s.value, NULL, 10) : 0;
     free(text);
     return result;
