@@ -155,9 +155,7 @@ namespace ATRConfig
                 ADCForGPS = ini.GetBoolValue("Configuration", "UseADCforGPS", false);
                 Hotkey = ini.GetIntValue("Configuration", "FMSHotKey", (int)Keys.K);
                 Shift = ini.GetBoolValue("Configuration", "FMSShift", true);
-                // The default here is true while Default() sets Ctrl to false, so a missing key
-                // gives a different result than a fresh object.
-                Ctrl = ini.GetBoolValue("Configuration", "FMSCtrl", true);
+                Ctrl = ini.GetBoolValue("Configuration", "FMSCtrl", false);
 
                 Refresh[0] = (RefreshRate)ini.GetIntValue("Displays", "PFD", 5);
                 Refresh[1] = (RefreshRate)ini.GetIntValue("Displays", "ND", 5);

@@ -190,7 +190,7 @@ namespace ATRConfig.Tests
             Assert.Equal(StartupType.Taxi, loaded.Startup);
             Assert.Equal((int)Keys.K, loaded.Hotkey);
             Assert.True(loaded.Shift);
-            Assert.True(loaded.Ctrl);
+            Assert.False(loaded.Ctrl);
             Assert.True(loaded.LockAspectRatio);
             Assert.Equal(new[] { RefreshRate.Fastest, RefreshRate.Fastest, RefreshRate.Fastest, RefreshRate.Slower, RefreshRate.Slower }, loaded.Refresh);
             Assert.All(loaded.Volume, volume => Assert.Equal(19, volume));
