@@ -14,7 +14,7 @@
 struct spot
 {
     int section_found, key_found;
-    size_t section_end; /* just after the section's last non-blank line */
+    size_t section_start, section_end; /* just after its header; just after its last non-blank line */
     size_t value, value_end;
 };
 
@@ -62,7 +62,8 @@ static int same_name(const char *text, size_t start, size_t end, const char *nam
         && strncasecmp(text + start, name + name_start, end - start) == 0;
 }
 
-/* A missing file has no text and a length of 0, so it holds nothing. */
+/* A missing file has no text and a length of 0, so it holds nothing. With no key, the whole
+   section is gone through. */
 static struct spot locate(const char *text, size_t length, const char *section, const char *key)
 {
     struct spot s = { 0 };
@@ -84,7 +85,7 @@ static struct spot locate(const char *text, size_t length, const char *section, 
                 size_t name_start = start + 1, name_end = close - text;
                 trim(text, &name_start, &name_end);
                 inside = s.section_found = same_name(text, name_start, name_end, section);
-                s.section_end = pos;
+                s.section_start = s.section_end = pos;
             }
             continue;
         }
@@ -97,7 +98,7 @@ static struct spot locate(const char *text, size_t length, const char *section, 
         size_t key_end = equals - text;
         s.value = key_end + 1;
         trim(text, &start, &key_end);
-        if (same_name(text, start, key_end, key))
+        if (key && same_name(text, start, key_end, key))
         {
             s.key_found = 1;
             s.value_end = end;
@@ -139,6 +140,34 @@ int GetPrivateProfileInt(const char *section, const char *key, int def, const ch
     int result = !s.key_found ? def : s.value < s.value_end ? (int)strtol(text + s.value, NULL, 10) : 0;
     free(text);
     return result;
+}
+
+/* Each non-blank line of the section, trimmed and ended by '\0', and one more '\0' after the
+   last; what doesn't fit is cut off and size - 2 returned. */
+long GetPrivateProfileSection(const char *section, char *buffer, int size, const char *file_name)
+{
+    size_t length, used = 0, room = (size_t)size - 2;
+    char *text = read_file(file_name, &length);
+    struct spot s = locate(text, length, section, NULL);
+    for (size_t pos = s.section_start; s.section_found && pos < s.section_end && used < room;)
+    {
+        size_t start = pos, end = pos;
+        while (end < s.section_end && text[end] != '\n')
+            ++end;
+        pos = end + 1;
+        trim(text, &start, &end);
+        if (start == end)
+            continue;
+        size_t count = end - start < room - used ? end - start : room - used;
+        memcpy(buffer + used, text + start, count);
+        used += count;
+        buffer[used] = '\0';
+        if (used < room)
+            ++used;
+    }
+    buffer[used] = buffer[used + 1] = '\0';
+    free(text);
+    return (long)used;
 }
 
 long WritePrivateProfileString(const char *section, const char *key, const char *value,

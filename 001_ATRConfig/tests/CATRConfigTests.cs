@@ -199,5 +199,14 @@ namespace ATRConfig.Tests
             Assert.Equal(PanelView.Standard, loaded.PanelView);
             Assert.Equal(PanelColor.Brown, loaded.PanelColor);
         }
+
+        [Fact]
+        public void GetSectionGivesTheKeyAndValueLinesOfTheSection()
+        {
+            var ini = new IniFiles.IniFile(aircraft + "Aircraft.cfg");
+
+            Assert.Equal(new[] { "title=Livery B" }, ini.GetSection("FLTSIM.1").Split('\0'));
+            Assert.Equal("max_gross_weight=49604", ini.GetSection("weight_and_balance").Split('\0')[0]);
+        }
     }
 }

@@ -18,7 +18,7 @@ namespace IniFiles
         [DllImport("kernel32")]
         private static extern int GetPrivateProfileInt(string section, string key, int val, string filePath);
         [DllImport("kernel32")]
-        private static extern long GetPrivateProfileSection(string section, string returnedstring, int size, string filepath);
+        private static extern long GetPrivateProfileSection(string section, [Out] char[] returnedstring, int size, string filepath);
 
         public IniFile(string INIPath)
         {
@@ -89,9 +89,9 @@ namespace IniFiles
 
         public string GetSection(string Section)   // String
         {
-            string RetVal = new string(' ', 256); // Create a string filled with 256 spaces   
+            char[] RetVal = new char[256]; // The section's key=value lines, each ended by '\0'
             GetPrivateProfileSection(Section, RetVal, RetVal.Length, path);
-            return RetVal;
+            return new string(RetVal).TrimEnd('\0');
         }
 
         /// <summary>
