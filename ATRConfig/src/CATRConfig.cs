@@ -319,7 +319,7 @@ namespace ATRConfig
                 for (int iSection = 0; iSection < 1024; iSection++)
                 {
                     string section = "fltsim." + Convert.ToString(iSection);
-                    if (ini.SectionExists(section, "title") != true)
+                    if (ini.HasValue(section, "title") != true)
                         break;
 
                     if (PanelView == PanelView.WideView)
@@ -392,7 +392,7 @@ namespace ATRConfig
                     // Section names are zero-padded to two digits, e.g. window05; the loop stops
                     // at the first window without an ident key.
                     string window = "window" + Convert.ToString(iWindow).PadLeft(2, '0');
-                    if (!ini.SectionExists(window, "ident"))
+                    if (!ini.HasValue(window, "ident"))
                         break;
                     // Gauge numbers 0-255 are all probed because gaps in the numbering do not end
                     // the scan.
@@ -413,7 +413,7 @@ namespace ATRConfig
                 for (int iWindow = 1; iWindow < 9; ++iWindow)
                 {
                     string window = "vcockpit" + Convert.ToString(iWindow).PadLeft(2, '0');
-                    if (!ini.SectionExists(window, "texture"))
+                    if (!ini.HasValue(window, "texture"))
                         break;
                     for (int iGauge = 0; iGauge < 256; ++iGauge)
                     {
@@ -437,7 +437,7 @@ namespace ATRConfig
                 for (int iWindow = 0; iWindow < 29; ++iWindow)
                 {
                     string window = "window" + Convert.ToString(iWindow).PadLeft(2, '0');
-                    if (!ini.SectionExists(window, "ident"))
+                    if (!ini.HasValue(window, "ident"))
                         break;
                     for (int iGauge = 0; iGauge < 256; ++iGauge)
                     {
@@ -456,7 +456,7 @@ namespace ATRConfig
                 for (int iWindow = 1; iWindow < 9; ++iWindow)
                 {
                     string window = "vcockpit" + Convert.ToString(iWindow).PadLeft(2, '0');
-                    if (!ini.SectionExists(window, "texture"))
+                    if (!ini.HasValue(window, "texture"))
                         break;
                     for (int iGauge = 0; iGauge < 256; ++iGauge)
                     {

@@ -95,10 +95,9 @@ namespace IniFiles
         }
 
         /// <summary>
-        /// Despite the name, this checks the key; a key present with an empty value also reports
-        /// false.
+        /// True when the key is present with a non-empty value.
         /// </summary>
-        public bool SectionExists(string Section, string Key)
+        public bool HasValue(string Section, string Key)
         {
             var RetVal = new StringBuilder(256);
             GetPrivateProfileString(Section, Key, "", RetVal, 256, path);
