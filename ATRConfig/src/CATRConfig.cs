@@ -141,9 +141,9 @@ namespace ATRConfig
                 IniFile ini = new IniFile(Path);
                 // The stored ints are cast to the enums without range checks, so an out-of-range
                 // number in the file becomes an undefined enum value.
-                Startup = (StartupType)ini.GetIntValue("Configuration", "Startup", 2);
+                Startup = (StartupType)ini.GetIntValue("Configuration", "Startup", (int)StartupType.Taxi);
                 Reflections = ini.GetBoolValue("Configuration", "Reflections", true);
-                CabinType = (CabinType)ini.GetIntValue("Configuration", "CabinSelection", 0);
+                CabinType = (CabinType)ini.GetIntValue("Configuration", "CabinSelection", (int)CabinType.Standard);
                 Units = ini.GetIntValue("Configuration", "Units", 0);
                 YDAutoOff = ini.GetBoolValue("Configuration", "YDAutoOff", true);
                 APAutoOff = ini.GetBoolValue("Configuration", "APAutoOff", true);
@@ -157,11 +157,11 @@ namespace ATRConfig
                 Shift = ini.GetBoolValue("Configuration", "FMSShift", true);
                 Ctrl = ini.GetBoolValue("Configuration", "FMSCtrl", false);
 
-                Refresh[0] = (RefreshRate)ini.GetIntValue("Displays", "PFD", 5);
-                Refresh[1] = (RefreshRate)ini.GetIntValue("Displays", "ND", 5);
-                Refresh[2] = (RefreshRate)ini.GetIntValue("Displays", "VSI", 5);
-                Refresh[3] = (RefreshRate)ini.GetIntValue("Displays", "MCDU", 1);
-                Refresh[4] = (RefreshRate)ini.GetIntValue("Displays", "ADU", 1);
+                Refresh[0] = (RefreshRate)ini.GetIntValue("Displays", "PFD", (int)RefreshRate.Fastest);
+                Refresh[1] = (RefreshRate)ini.GetIntValue("Displays", "ND", (int)RefreshRate.Fastest);
+                Refresh[2] = (RefreshRate)ini.GetIntValue("Displays", "VSI", (int)RefreshRate.Fastest);
+                Refresh[3] = (RefreshRate)ini.GetIntValue("Displays", "MCDU", (int)RefreshRate.Slower);
+                Refresh[4] = (RefreshRate)ini.GetIntValue("Displays", "ADU", (int)RefreshRate.Slower);
                 LockAspectRatio = ini.GetBoolValue("Displays", "LockAspectRatio", true);
 
                 Sound[0] = ini.GetBoolValue("Sounds", "Copilot", true);
@@ -175,8 +175,8 @@ namespace ATRConfig
                 Sound[4] = ini.GetBoolValue("Sounds", "Ambient", true);
                 Volume[4] = ini.GetIntValue("Sounds", "Ambient Volume", 19);
 
-                VCTextures = (VCTexture)ini.GetIntValue("ConfigSave", "VCTextures", 1);
-                VCGauges = (VCGauge)ini.GetIntValue("ConfigSave", "VCGauges", 1);
+                VCTextures = (VCTexture)ini.GetIntValue("ConfigSave", "VCTextures", (int)VCTexture.HighRes);
+                VCGauges = (VCGauge)ini.GetIntValue("ConfigSave", "VCGauges", (int)VCGauge.HighRes);
 
                 // Seating chart
                 for (int iRow = 0; iRow < 17; ++iRow)
@@ -186,7 +186,7 @@ namespace ATRConfig
                         string sKey = "Seat." + iRow.ToString() + "." + iSeat.ToString();
                         // Seats are stored row by row, four per row, so key "Seat.3.2" maps to
                         // index 3*4+2 = 14; 17 rows cover all 68 entries of Seat.
-                        Seat[iRow * 4 + iSeat] = (SeatType)ini.GetIntValue("ConfigSave", sKey, 0);
+                        Seat[iRow * 4 + iSeat] = (SeatType)ini.GetIntValue("ConfigSave", sKey, (int)SeatType.Empty);
                     }
                 }
 
