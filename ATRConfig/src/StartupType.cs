@@ -1,7 +1,7 @@
 namespace ATRConfig
 {
     /// <summary>
-    /// ColdAndDark is 0 and acts as the default when a value is missing.
+    /// ColdAndDark is 0; a missing value loads as Taxi.
     /// </summary>
     public enum StartupType : int
     {

@@ -1,7 +1,7 @@
 namespace ATRConfig
 {
     /// <summary>
-    /// Standard is 0, the value read when the key is absent.
+    /// Standard is 0; a missing value loads as HighRes.
     /// </summary>
     public enum VCGauge : int
     {
