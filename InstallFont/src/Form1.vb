@@ -31,7 +31,6 @@ Public Class Form1
     End Function
 
     Sub InstallFont(ByVal FontFile As String, ByVal FontName As String, Optional ByVal SourceFontPath As String = "")
-        Dim g As Integer
         Dim result As Integer
 
         Dim destFile As String
@@ -62,7 +61,7 @@ Public Class Form1
         result = AddFontResource(destFile)
 
         'notify other windows...
-        g = SendMessage(HWND_BROADCAST, WM_FONTCHANGE, 0, 0)
+        SendMessage(HWND_BROADCAST, WM_FONTCHANGE, 0, 0)
 
         ' Writes the font under the [fonts] profile section so it stays registered after a
         ' restart. From here on, result holds this call's return, not AddFontResource's.
